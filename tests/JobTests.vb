@@ -65,6 +65,7 @@ Public Class JobTests
         Assert.False(Directory.Exists(mRun.Item("b/empty")))
         Assert.True(File.Exists(lFull))
         Assert.True(File.Exists(lOld))
+        Assert.StartsWith($"EraseTemp session information{vbLf}2 folders deleted, 0 files deleted", mRun.Events()(1))
     End Sub
 
     <Fact>

@@ -258,7 +258,7 @@ Public Class EraseTree
                     ' Only files directly in d are counted, and only one level below pPath is
                     ' scanned.
                     If d.GetFiles.Length = 0 Then
-                        DeleteFolder(d.FullName, pKeepReadOnly)
+                        If DeleteFolder(d.FullName, pKeepReadOnly) Then RaiseEvent FolderDeleted(d.FullName)
                     Else
                         lResult = False
                         If Not mHideSkipped Then SendInfo($"Folder {d.FullName} skipped", Color.Blue)
