@@ -152,8 +152,8 @@ Public Class JobTests
 
     <Fact>
     Public Sub NoClose_keeps_the_window_open_after_the_run()
+        Directory.CreateDirectory(mRun.Item("a"))
         Using lProcess As Process = mRun.Start($"/NoDisclaimer /NoUpdateCheck /DelayClose:0 /NoClose /Path:""{mRun.Item("a")}""")
-            Directory.CreateDirectory(mRun.Item("a"))
             For lWait As Integer = 1 To 100
                 If mRun.Events().Contains("EraseTemp ended") Then Exit For
                 Threading.Thread.Sleep(200)
