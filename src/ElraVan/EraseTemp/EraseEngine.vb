@@ -306,6 +306,7 @@ Class EraseEngine
         cParameterHideskipped, _
         cParameterFilestokeep, _
         cParameterQuestion, _
+        cParameterHelp, _
         cParameterRegex, _
         cParameterKeepregex, _
         cParameterNoupdatecheck, _

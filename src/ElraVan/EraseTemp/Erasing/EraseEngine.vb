@@ -401,6 +401,7 @@ Namespace ElraVan.EraseTemp.Erasing
                               CParameterHideskipped,
                               CParameterFilestokeep,
                               CParameterQuestion,
+                              CParameterHelp,
                               CParameterRegex,
                               CParameterKeepregex,
                               CParameterNoupdatecheck,
