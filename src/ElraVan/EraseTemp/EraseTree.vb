@@ -225,6 +225,8 @@ Namespace ElraVan.EraseTemp
                                     ' failure.
                                     If DeleteFolder(xDirFound.FullName, pKeepReadOnly) Then
                                         RaiseEvent FolderDeleted(xDirFound.FullName)
+                                    Else
+                                        xRet = False
                                     End If
                                 End If
                             Else

@@ -157,6 +157,8 @@ Public Class EraseTree
                             If Not pKeepFolders Then
                                 If DeleteFolder(d.FullName, pKeepReadOnly) Then
                                     RaiseEvent FolderDeleted(d.FullName)
+                                Else
+                                    lResult = False
                                 End If
                             End If
 
