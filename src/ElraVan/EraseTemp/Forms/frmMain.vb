@@ -63,12 +63,6 @@ Partial Public Class frmMain
                 mEraseEngine.TestMode = True
             End If
 
-            mStep = "Update caption"
-            Text = Assembly.GetExecutingAssembly.GetName.Name
-            If mEraseEngine.TestMode Then
-                Text &= " - TESTMODE! Nothing will be deleted!"
-            End If
-
             mStep = "Display basic info"
             AddText($"{System.Windows.Forms.Application.ProductName} V{System.Windows.Forms.Application.ProductVersion}")
             AddText(" ")
@@ -93,6 +87,12 @@ Partial Public Class frmMain
             If mVersion.FirstRun AndAlso Not mAppl.AH.Contains("NODISCLAIMER") Then
                 mEraseEngine.TestMode = True
                 mAppl.AH.Add("NOCLOSE", String.Empty)
+            End If
+
+            mStep = "Update caption"
+            Text = Assembly.GetExecutingAssembly.GetName.Name
+            If mEraseEngine.TestMode Then
+                Text &= " - TESTMODE! Nothing will be deleted!"
             End If
 
             mStep = "Modify images"
