@@ -127,8 +127,8 @@ Class EraseEngine
       ' This must come before the check below, because it may add TEMP and DUMP to the argument
       ' list.
       ParseArguments()
-      ' AreAllArgumentsInvalid returns True only when every argument is recognised.
-      If Not AreAllArgumentsInvalid() Then Exit Sub
+      ' AreAllArgumentsValid returns True only when every argument is recognised.
+      If Not AreAllArgumentsValid() Then Exit Sub
 
       ' Actions run in the order the arguments are stored, and all of them share the same filters.
       ' The counters add up across every action.
@@ -285,7 +285,7 @@ Class EraseEngine
   ''' The first unknown argument is reported and stops the check. SILENT, MINIMIZED, NOCLOSE,
   ''' NODISCLAIMER and ? are accepted here but have no effect in this class.
   ''' </summary>
-  Private Function AreAllArgumentsInvalid() As Boolean
+  Private Function AreAllArgumentsValid() As Boolean
     For Each lArgument As Argument In mAppl.AH
       Select Case lArgument.ArgumentName
         Case cParameterPath, _

@@ -17,7 +17,7 @@ Namespace ElraVan.EraseTemp.Erasing
 
           ''' <summary>
           ''' Switch names are matched against ArgumentName in Select Case statements. A new switch
-          ''' must also be added to the list in AreAllArgumentsInvalid, or it is rejected as
+          ''' must also be added to the list in AreAllArgumentsValid, or it is rejected as
           ''' invalid.
           ''' </summary>
           Public Const CParameterTest As String = "TEST"
@@ -172,7 +172,7 @@ Namespace ElraVan.EraseTemp.Erasing
                     End If
 
                     'Check if any invalid arguments are specified
-                    If AreAllArgumentsInvalid() = False Then
+                    If AreAllArgumentsValid() = False Then
                          Return
                     End If
 
@@ -380,7 +380,7 @@ Namespace ElraVan.EraseTemp.Erasing
                Return True
           End Function
 
-          Private Function AreAllArgumentsInvalid() As Boolean
+          Private Function AreAllArgumentsValid() As Boolean
                For Each lArgument As Common.Argument In mAppl.AH
                     Select Case lArgument.ArgumentName
                          Case CParameterPath,

@@ -19,8 +19,8 @@ Class EraseEngine
   Private m_Logger As Logger
 
   ''' <summary>
-  ''' These are argument names matched by Select Case in Execute and AreAllArgumentsInvalid. A name
-  ''' must be in AreAllArgumentsInvalid's list for the run to proceed.
+  ''' These are argument names matched by Select Case in Execute and AreAllArgumentsValid. A name
+  ''' must be in AreAllArgumentsValid's list for the run to proceed.
   ''' </summary>
   Public Const cPARAMETER_TEST As String = "TEST"
   Public Const cPARAMETER_PATH As String = "PATH"
@@ -148,7 +148,7 @@ Class EraseEngine
       ' The function returns True only when every argument name is in its accepted list. Any
       ' unknown name stops the run before anything is deleted. The check runs after
       ' ParseArguments, so the TEMP and DUMP defaults added there are checked too.
-      If AreAllArgumentsInvalid() = False Then Exit Sub
+      If AreAllArgumentsValid() = False Then Exit Sub
 
       ' Empty whatever path we wish to empty.
       For intCounter As Integer = 1 To m_Appl.AH.ArgumentCount
@@ -316,8 +316,8 @@ Class EraseEngine
     End If
   End Sub
 
-  Private Function AreAllArgumentsInvalid() As Boolean
-    ' A=>EraseEngine.AreAllArgumentsInvalid
+  Private Function AreAllArgumentsValid() As Boolean
+    ' A=>EraseEngine.AreAllArgumentsValid
     ' Does:      Checks wether all arguments at the command-line are invalid or valid
     ' Dependant: Like
     ' Called by: EraseEngine.Execute
