@@ -31,13 +31,13 @@ Partial Public Class frmMain
     Dim mStartDrag As Point
 
 
-    Public Sub New(ByVal objA As Application)
+    Public Sub New(ByVal pAppl As Application)
 
         Try
             ' This call is required by the designer.
             InitializeComponent()
 
-            mAppl = objA
+            mAppl = pAppl
         Catch ex As Exception
             Try
                 ' A failure while logging is swallowed so the constructor never throws.
@@ -50,58 +50,58 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub frmMain_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Dim mStep As String = String.Empty
+        Dim lStep As String = String.Empty
 
         Try
-            mStep = "Create EraseEngine"
+            lStep = "Create EraseEngine"
             ' The engine must exist before the steps below set TestMode and display options on it.
             ' The form is passed as its IDisplayInformation.
             mEraseEngine = New EraseEngine(mAppl, Me)
 
-            mStep = "Check for test mode"
+            lStep = "Check for test mode"
             If mAppl.AH.Contains("TEST") Then
                 mEraseEngine.TestMode = True
             End If
 
-            mStep = "Display basic info"
+            lStep = "Display basic info"
             AddText($"{System.Windows.Forms.Application.ProductName} V{System.Windows.Forms.Application.ProductVersion}")
             AddText(" ")
             ' Command() adds the raw command line to the event log entry.
             LogError.WriteToEventLog($"{System.Windows.Forms.Application.ProductName} V{System.Windows.Forms.Application.ProductVersion} started{vbCrLf}{Command()}", EventLogEntryType.Information)
 
-            mStep = "Center Form"
+            lStep = "Center Form"
             SysUtilities.CenterForm(Me)
 
-            mStep = "Version Check"
+            lStep = "Version Check"
             Dim lMessage As String = String.Empty
             If Not mAppl.AH.Contains("NODISCLAIMER") Then
                 lMessage = "This program deletes old files in various Temp folders on your computer! This time the program will be started in test mode. (You can do this again with the /Test switch.) This runs the program without actually deleting any files! Do you want to continue?"
             End If
-            Dim mVersion As New VersionCheck(lMessage)
-            mnuToolsCheckForUpdatesEveryMonth.Checked = mVersion.GetMonthlyVersionCheck(False)
+            Dim lVersion As New VersionCheck(lMessage)
+            mnuToolsCheckForUpdatesEveryMonth.Checked = lVersion.GetMonthlyVersionCheck(False)
             mnuRunAtLogonCurrentUser.Checked = CheckRunAtLogonCurrentUser()
             mnuRunAtLogonAllUsers.Checked = CheckRunAtLogonAllUsers()
 
             ' On first run, and unless /NoDisclaimer is given, test mode is forced and NOCLOSE is
             ' added. NOCLOSE must be added before the check below so the window stays pinned open.
-            If mVersion.FirstRun AndAlso Not mAppl.AH.Contains("NODISCLAIMER") Then
+            If lVersion.FirstRun AndAlso Not mAppl.AH.Contains("NODISCLAIMER") Then
                 mEraseEngine.TestMode = True
                 mAppl.AH.Add("NOCLOSE", String.Empty)
             End If
 
-            mStep = "Update caption"
+            lStep = "Update caption"
             Text = Assembly.GetExecutingAssembly.GetName.Name
             If mEraseEngine.TestMode Then
                 Text &= " - TESTMODE! Nothing will be deleted!"
             End If
 
-            mStep = "Modify images"
+            lStep = "Modify images"
             ' MakeTransparent() turns the colour of each bitmap's lower-left pixel transparent. It
             ' changes the bitmaps in place, before imgPin takes one of them.
             CType(imgPinned.Image, Bitmap).MakeTransparent()
             CType(imgUnpinned.Image, Bitmap).MakeTransparent()
 
-            mStep = "Set initial values"
+            lStep = "Set initial values"
             imgPin.Image = imgUnpinned.Image
             mPinned = False
             mFinished = False
@@ -110,7 +110,7 @@ Partial Public Class frmMain
                 PinDown()
             End If
 
-            mStep = "Detect silent mode"
+            lStep = "Detect silent mode"
             If mAppl.AH.Contains("SILENT") Then
                 AddText("Enter silent mode")
                 mEraseEngine.DisplayInformationAboutEachFile = False
@@ -132,14 +132,14 @@ Partial Public Class frmMain
             ' countdown runs.
             If Now.Year < 2015 Then
                 AddText("The current time of this computer is not valid!", Color.Red)
-                mStep = "Start thread fail"
+                lStep = "Start thread fail"
                 StartFailThread()
             Else
-                mStep = "Start thread execute"
+                lStep = "Start thread execute"
                 StartExecThread()
             End If
         Catch ex As Exception
-            LogError.ReportError(Me.GetType.FullName, MethodBase.GetCurrentMethod.Name, $"{ex.Message}{vbCrLf}({mStep})", "", False)
+            LogError.ReportError(Me.GetType.FullName, MethodBase.GetCurrentMethod.Name, $"{ex.Message}{vbCrLf}({lStep})", "", False)
         End Try
     End Sub
 
@@ -178,8 +178,7 @@ Partial Public Class frmMain
                 End Sub
             )
         Catch ex As Exception
-            ' Exit code 3 means the erase task could not be started.
-            Environment.ExitCode = 3
+            Environment.ExitCode = EraseEngine.CErrorExecution
             LogError.ReportError(Me.GetType.FullName, MethodBase.GetCurrentMethod.Name, ex.Message, "", False)
             AddText($"{Me.GetType.FullName}.{MethodBase.GetCurrentMethod.Name}: {ex.Message}", Color.Red)
         End Try
@@ -228,8 +227,8 @@ Partial Public Class frmMain
     End Sub
 
     Public Sub AddText(pText As String, pColor As Color) Implements IDisplayInformation.AddText
-        Dim mText As String = pText
-        Dim mColor As Color = pColor
+        Dim lText As String = pText
+        Dim lColor As Color = pColor
         Static sLineCounter As Integer = 0
 
         Try
@@ -248,23 +247,23 @@ Partial Public Class frmMain
 
                         sLineCounter += 1
 
-                        If IsNothing(mColor) Then
-                            mColor = Color.Black
+                        If IsNothing(lColor) Then
+                            lColor = Color.Black
                         End If
                         tboOutput.SelectionStart = Len(Me.tboOutput.Text)
                         tboOutput.SelectionLength = 0
-                        tboOutput.SelectionColor = mColor
+                        tboOutput.SelectionColor = lColor
 
                         ' Any trailing line breaks are trimmed and exactly one is added. An empty
                         ' string adds nothing, so callers pass " " to get a blank line.
-                        If mText <> "" Then
-                            mText = StringUtilities.RTrimText(mText, vbCrLf) & vbCrLf
+                        If lText <> "" Then
+                            lText = StringUtilities.RTrimText(lText, vbCrLf) & vbCrLf
                         End If
-                        tboOutput.SelectedText = mText
+                        tboOutput.SelectedText = lText
 
                     Catch ex As Exception
                         ' On failure, the whole log is replaced by this one text.
-                        tboOutput.Text = mText
+                        tboOutput.Text = lText
                     End Try
                 End Sub
                 )
@@ -345,12 +344,12 @@ Partial Public Class frmMain
         If mEraseEngine.NoUpdateCheck Then Exit Sub
 
         Try
-            Dim mNewVersion As New VersionCheck
+            Dim lNewVersion As New VersionCheck
             ' The handler is detached again after the check so the VersionCheck instance keeps no
             ' reference to the form. AddText marshals itself, so this can run on the worker task.
-            AddHandler mNewVersion.ShowInfo, AddressOf AddText
-            mNewVersion.ScheduleCheckNewVersion()
-            RemoveHandler mNewVersion.ShowInfo, AddressOf AddText
+            AddHandler lNewVersion.ShowInfo, AddressOf AddText
+            lNewVersion.ScheduleCheckNewVersion()
+            RemoveHandler lNewVersion.ShowInfo, AddressOf AddText
         Catch ex As Exception
             LogError.ReportError(Me.GetType.FullName, MethodBase.GetCurrentMethod.Name, ex.Message, "", False)
         End Try
@@ -360,8 +359,8 @@ Partial Public Class frmMain
         Try
             Cursor = Cursors.WaitCursor
             PinDown()
-            Dim mVersionCheck As New VersionCheck
-            mVersionCheck.CheckNewVersion()
+            Dim lVersionCheck As New VersionCheck
+            lVersionCheck.CheckNewVersion()
         Catch ex As Exception
             LogError.ReportError(Me.GetType.FullName, MethodBase.GetCurrentMethod.Name, ex.Message, "", False)
         Finally
@@ -374,8 +373,8 @@ Partial Public Class frmMain
             Cursor = Cursors.WaitCursor
             PinDown()
             mnuToolsCheckForUpdatesEveryMonth.Checked = Not mnuToolsCheckForUpdatesEveryMonth.Checked
-            Dim mVersionCheck As New VersionCheck
-            mVersionCheck.SetMonthlyVersionCheck(mnuToolsCheckForUpdatesEveryMonth.Checked)
+            Dim lVersionCheck As New VersionCheck
+            lVersionCheck.SetMonthlyVersionCheck(mnuToolsCheckForUpdatesEveryMonth.Checked)
         Catch ex As Exception
             Try
                 LogError.ReportError(Me.GetType.FullName, MethodBase.GetCurrentMethod.Name, ex.Message, "", False)
@@ -488,7 +487,7 @@ Partial Public Class frmMain
         Return Not String.IsNullOrEmpty(RegUtilities.GetKeyValue(cRunAtLogonAllUsers, cRunAtLogonItem, String.Empty))
     End Function
 
-    Private Sub frmSplash_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub frmMain_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 ' Screen coordinates are used because the form itself moves during the drag, so
@@ -500,23 +499,23 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub frmSplash_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
-        Dim mMousePos As Point
+    Private Sub frmMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+        Dim lMousePos As Point
 
         Try
             If mDrag Then
-                mMousePos = MousePosition
-                Top += (mMousePos.Y - mStartDrag.Y)
-                Left += (mMousePos.X - mStartDrag.X)
+                lMousePos = MousePosition
+                Top += (lMousePos.Y - mStartDrag.Y)
+                Left += (lMousePos.X - mStartDrag.X)
                 ' The start point is reset on every move, so each move applies only the change
                 ' since the last event.
-                mStartDrag = mMousePos
+                mStartDrag = lMousePos
             End If
         Catch ex As Exception
         End Try
     End Sub
 
-    Private Sub frmSplash_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Private Sub frmMain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 mDrag = False

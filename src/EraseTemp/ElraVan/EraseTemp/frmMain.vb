@@ -360,7 +360,7 @@ Partial Friend Class frmMain
 #Region " Drag window "
    Private m_blnDrag As Boolean = False
    Private m_ptStartDrag As Point
-   Private Sub frmSplash_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
+   Private Sub frmMain_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
       Try
          If e.Button = Windows.Forms.MouseButtons.Left Then
             m_ptStartDrag = Control.MousePosition
@@ -369,7 +369,7 @@ Partial Friend Class frmMain
       Catch
       End Try
    End Sub
-   Private Sub frmSplash_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
+   Private Sub frmMain_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
       Try
          If m_blnDrag = True Then
             Dim ptCurrent As Point = Control.MousePosition
@@ -382,7 +382,7 @@ Partial Friend Class frmMain
       Catch
       End Try
    End Sub
-   Private Sub frmSplash_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
+   Private Sub frmMain_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
       Try
          If e.Button = Windows.Forms.MouseButtons.Left Then
             m_blnDrag = False
