@@ -10,24 +10,24 @@ Public Class Application
     End Sub
 
     ''' <summary>
-    ''' Reads the switches, then shows help or runs the main form until it closes. s and pTName
-    ''' record the current step for the error text in the Catch.
+    ''' Reads the switches, then shows help or runs the main form until it closes. lStep and
+    ''' lObjectName record the current step for the error text in the Catch.
     ''' </summary>
     Public Sub Main()
-        Dim s As String = String.Empty
-        Dim pTName As String = String.Empty
+        Dim lStep As String = String.Empty
+        Dim lObjectName As String = String.Empty
         Try
-            s = "Create the ArgumentHandler Object"
-            pTName = "ArgumentHandler"
+            lStep = "Create the ArgumentHandler Object"
+            lObjectName = "ArgumentHandler"
             ' Created before frmMain, which receives this Application, so AH is already set while
             ' the form is being constructed.
             mAH = New ElraVan.Common.ArgumentHandler
 
-            s = "Create the AppMain Object"
-            pTName = "frmMain"
+            lStep = "Create the AppMain Object"
+            lObjectName = "frmMain"
             frm = New EraseTemp.Forms.frmMain(Me)
 
-            s = "Check: ?"
+            lStep = "Check: ?"
             ' Or evaluates both checks. End stops the process at once, so the main form is never
             ' shown and nothing after this runs.
             If mAH.Contains("HELP") Or mAH.Contains("?") Then
@@ -35,7 +35,7 @@ Public Class Application
                 End
             End If
 
-            s = "Set FormWindowState"
+            lStep = "Set FormWindowState"
             ' Silent takes precedence over Minimized and also hides the taskbar button. Both are
             ' set before Run so the form opens in that state.
             If mAH.Contains("SILENT") Then
@@ -47,9 +47,9 @@ Public Class Application
                 End If
             End If
 
-            ' pTName stays "frmMain" from here on, so the error text names it for any later
+            ' lObjectName stays "frmMain" from here on, so the error text names it for any later
             ' failure.
-            s = "Show Form"
+            lStep = "Show Form"
             ' Blocks until the main form closes.
             System.Windows.Forms.Application.Run(frm)
 
@@ -58,7 +58,7 @@ Public Class Application
             ' If reporting succeeds, End stops the process; if reporting throws, the failure is
             ' swallowed and Main returns normally.
             Try
-                Logging.LogError.ReportError(Me.GetType().FullName, Reflection.MethodBase.GetCurrentMethod.Name, "CreateObject " & pTName & " failed (" & s & "): " & ex.Message, "", False)
+                Logging.LogError.ReportError(Me.GetType().FullName, Reflection.MethodBase.GetCurrentMethod.Name, "CreateObject " & lObjectName & " failed (" & lStep & "): " & ex.Message, "", False)
                 End
             Catch
             End Try
