@@ -103,7 +103,6 @@ Public Class EraseTree
 
             Return True
         Catch ex As Exception
-            Dim lErrorText As String = $"{Me.GetType.FullName}.{System.Reflection.MethodInfo.GetCurrentMethod.Name}: {ex.Message}"
             SendInfo($"Failed to delete folder {pPath}", Color.Red)
             Return False
         End Try
@@ -121,7 +120,6 @@ Public Class EraseTree
                                  pRecurseSubdirectories As Boolean,
                                  pKeepReadOnly As Boolean) As Boolean
 
-        Dim lPhase As String = String.Empty
         Dim lResult As Boolean = True
 
         Try
@@ -137,7 +135,6 @@ Public Class EraseTree
             If dir.Exists Then
 
                 If pRecurseSubdirectories Then
-                    lPhase = "Process folders"
                     Dim dirs As DirectoryInfo() = dir.GetDirectories()
                     For Each d As DirectoryInfo In dirs
                         ' Subfolders are emptied before this folder's own files are handled. A
@@ -171,7 +168,6 @@ Public Class EraseTree
                     Next
                 End If
 
-                lPhase = "Process files"
                 SendUpdateStatusBar(pPath)
                 Dim files As FileInfo() = dir.GetFiles
 
@@ -183,7 +179,7 @@ Public Class EraseTree
                 ' are always kept. For example, 10 files with pFilesToKeep = 3 gives 7, so the 3
                 ' newest survive. When pFilesToKeep is at least the file count, this is 0 and
                 ' nothing here is deleted.
-                Dim lSkippedFileCount As Integer = Math.Max((files.Length - pFilesToKeep), 0)
+                Dim lDeletableFileCount As Integer = Math.Max((files.Length - pFilesToKeep), 0)
 
                 For Each f As FileInfo In files
 
@@ -193,7 +189,7 @@ Public Class EraseTree
                     ' A kept file leaves this folder non-empty, so the result turns False and the
                     ' caller won't try to delete the folder. The message is shown even when
                     ' mHideSkipped is set.
-                    If lSkippedFileCount = 0 Then
+                    If lDeletableFileCount = 0 Then
                         lResult = False
                         SendInfo($"File {lFile} saved", Color.Green)
                         RaiseEvent FileSkipped(lFile, lLength)
@@ -209,7 +205,7 @@ Public Class EraseTree
                         End If
                         ' This counts down whether or not the delete worked, so the number of
                         ' newest files kept stays exactly pFilesToKeep.
-                        lSkippedFileCount -= 1
+                        lDeletableFileCount -= 1
                     End If
 
                 Next
@@ -224,7 +220,7 @@ Public Class EraseTree
             ' Access errors return False, so the caller keeps this folder.
             Try
                 SendInfo(ex.Message, Color.Red)
-            Catch z As Exception
+            Catch
             End Try
 
             Return False
@@ -233,7 +229,7 @@ Public Class EraseTree
             Try
                 Dim lErrorText As String = $"{Me.GetType.FullName}.{System.Reflection.MethodInfo.GetCurrentMethod.Name}: {ex.Message}"
                 SendInfo(lErrorText, Color.Red)
-            Catch z As Exception
+            Catch
             End Try
 
             Return False
