@@ -45,7 +45,7 @@ Class Application
     Catch ex As Exception
       Try
         ' Nested so that a failure while logging is swallowed instead of escaping Main.
-        LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, "CreateObject " & Obj & " failed (" & Msg & "): " & ex.Message, "", False)
+        LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod().Name, "CreateObject " & Obj & " failed (" & Msg & "): " & ex.Message, "", False)
         End
       Catch err As Exception
 

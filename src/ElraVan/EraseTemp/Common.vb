@@ -9,7 +9,7 @@ Module Common
       app.Main()
       app.Dispose()
     Catch ex As Exception
-      LogError.i("Common", System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, "", False)
+      LogError.ReportError("Common", System.Reflection.MethodBase.GetCurrentMethod().Name, ex.Message, "", False)
       MsgBox("Common.Main: " & ex.Message)
     End Try
   End Sub

@@ -190,7 +190,7 @@ Class EraseEngine
       AddText(" ")
       LogError.WriteToEventLog("EraseTemp ended" & vbCrLf & lText, EventLogEntryType.Information)
     Catch ex As Exception
-      LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
+      LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
       AddText(String.Format("{0}.{1}: {2}", Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message), Drawing.Color.Red)
     End Try
   End Sub
@@ -402,7 +402,7 @@ Class EraseEngine
 
     Catch ex As Exception
       Try
-        LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
+        LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
         AddText(String.Format("{0}.{1}: {2}", Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message), Drawing.Color.Red)
       Catch
       End Try
@@ -423,7 +423,7 @@ Class EraseEngine
 
     Catch ex As Exception
       Try
-        LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
+        LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
         AddText(String.Format("{0}.{1}: {2}", Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message), Drawing.Color.Red)
       Catch
       End Try
@@ -445,7 +445,7 @@ Class EraseEngine
 
     Catch ex As Exception
       Try
-        LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
+        LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
         AddText(String.Format("{0}.{1}: {2}", Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message), Drawing.Color.Red)
       Catch
       End Try
@@ -469,7 +469,7 @@ Class EraseEngine
 
       EmptyFolder(pPath, pFileMask, pFileKeepMask, pDaysToKeep, pFilesToKeep, pIgnoreLastAccessed)
     Catch ex As Exception
-      LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
+      LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
       AddText(String.Format("{0}.{1}: {2}", Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message), Drawing.Color.Red)
     End Try
   End Sub
@@ -479,7 +479,7 @@ Class EraseEngine
     Try
       AddText(pText, pColor)
     Catch ex As Exception
-      LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
+      LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
       AddText(String.Format("{0}.{1}: {2}", Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message), Drawing.Color.Red)
     End Try
   End Sub
@@ -488,7 +488,7 @@ Class EraseEngine
     Try
       UpdateStatusBar(pText)
     Catch ex As Exception
-      LogError.i(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
+      LogError.ReportError(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message)
       AddText(String.Format("{0}.{1}: {2}", Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.Name, ex.Message), Drawing.Color.Red)
     End Try
   End Sub

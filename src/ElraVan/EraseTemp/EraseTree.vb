@@ -39,9 +39,9 @@ Namespace ElraVan.EraseTemp
         Public Class FileDateComparer
             Implements IComparer
             Public Function Compare(ByVal pX As Object, ByVal pY As Object) As Integer Implements IComparer.Compare
-                Dim xFram As FileInfo = CType(pX, FileInfo)
-                Dim yFram As FileInfo = CType(pY, FileInfo)
-                Return DateTime.Compare(xFram.LastWriteTime, yFram.LastWriteTime)
+                Dim xFile As FileInfo = CType(pX, FileInfo)
+                Dim yFile As FileInfo = CType(pY, FileInfo)
+                Return DateTime.Compare(xFile.LastWriteTime, yFile.LastWriteTime)
             End Function
         End Class
 
@@ -253,10 +253,10 @@ Namespace ElraVan.EraseTemp
                     ' 0 and every file is saved.
                     Dim xSave As Integer = Math.Max(xAFiles.Length - pFilesToKeep, 0)
 
-                    For Each xFram As FileInfo In xAFiles
+                    For Each xFile As FileInfo In xAFiles
                         Application.DoEvents()
-                        Dim xFileName As String = xFram.FullName
-                        Dim xFileSize As Long = xFram.Length
+                        Dim xFileName As String = xFile.FullName
+                        Dim xFileSize As Long = xFile.Length
                         If xSave = 0 Then
                             ' A saved file leaves this folder with content, so returning False
                             ' stops the caller from deleting it.

@@ -19,7 +19,7 @@ Friend MustInherit Class LogError
   '/* METHODS
   '/*****************************************************************************************************
 
-  Friend Shared Sub i(ByVal pClass As String, _
+  Friend Shared Sub ReportError(ByVal pClass As String, _
              ByVal pMethod As String, _
              ByVal pErrorMessage As String, _
              Optional ByVal pInformation As String = "", _
@@ -27,22 +27,22 @@ Friend MustInherit Class LogError
 
     ' Any failure is swallowed, so reporting an error never throws to the caller.
     Try
-      Dim clsstring As String = ""
+      Dim lText As String = ""
 
       ' For example "Cleaner.Run: Access denied".
-      clsstring = String.Format("{0}.{1}: {2}", _
+      lText = String.Format("{0}.{1}: {2}", _
                   pClass, pMethod, pErrorMessage)
 
       ' Nothing or empty information adds no second line.
       If pInformation <> "" Then
-        clsstring = clsstring & vbCrLf & pInformation
+        lText = lText & vbCrLf & pInformation
       End If
 
       ' The result is ignored, so the message box still shows when logging fails.
-      WriteToEventLog(clsstring, EventLogEntryType.Error)
+      WriteToEventLog(lText, EventLogEntryType.Error)
 
       If pOutputMessage = True Then
-        MsgBox(clsstring)
+        MsgBox(lText)
       End If
     Catch ex As Exception
 
